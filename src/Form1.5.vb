@@ -539,7 +539,13 @@ Partial Public Class Form1
 				' The download runs asynchronously but is polled every 100 ms, so this call blocks
 				' its thread. Errors from the async download are not raised here, so success is
 				' judged only by the file existing.
+				' Mono's WebClient runs the steps of an async download through the caller's
+				' synchronization context, which this loop blocks on the form's thread; without one
+				' they run on the thread pool.
+				Dim callerContext As SynchronizationContext = SynchronizationContext.Current
+				SynchronizationContext.SetSynchronizationContext(Nothing)
 				myWebClient.DownloadFileAsync(New System.Uri(location), saveto)
+				SynchronizationContext.SetSynchronizationContext(callerContext)
 				While myWebClient.IsBusy
 					System.Threading.Thread.Sleep(100)
 				End While

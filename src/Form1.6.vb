@@ -21,6 +21,22 @@ Partial Public Class Form1
     Partial Public Class gsapi
         ' API declarations
 
+        ''' <summary>
+        ''' The form of the stdin, stdout and stderr callbacks that gsapi_set_stdio takes.
+        ''' </summary>
+        Public Delegate Function StdioCallBack(ByVal intGSInstanceHandle As IntPtr, ByVal strz As IntPtr, ByVal intBytes As Integer) As Integer
+
+        ''' <summary>
+        ''' What gsapi_revision fills: the product and copyright strings, the revision and its date.
+        ''' </summary>
+        <StructLayout(LayoutKind.Sequential)>
+        Public Structure GS_Revision
+            Public strProduct As IntPtr
+            Public strCopyright As IntPtr
+            Public intRevision As Integer
+            Public intRevisionDate As Integer
+        End Structure
+
         Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByVal dest As IntPtr, ByVal source As IntPtr, ByVal bytes As Long)
 
         ''' <summary>
@@ -129,6 +145,45 @@ Partial Public Class Form1
             gsdll_stderr = gsdll_stdout(intGSInstanceHandle, strz, intBytes)
         End Function
 
+        ''' <summary>
+        ''' Renders each page of the PDF with Ghostscript into PNG files named airportID1.png,
+        ''' airportID2.png, ... in destDir. Returns True when Ghostscript ran without an error.
+        ''' </summary>
+        Public Function ConvertFile(ByVal filename As String, ByVal destDir As String, ByVal airportID As String) As Boolean
+            Dim args As String() = {"ConvertFile", "-dNOPAUSE", "-dBATCH", "-dSAFER", "-sDEVICE=png16m", "-r150", "-sOutputFile=" & destDir & "\" & airportID & "%d.png", filename}
+            Dim argHandles(args.Length - 1) As GCHandle
+            Dim argPointers(args.Length - 1) As IntPtr
+            For i As Integer = 0 To args.Length - 1
+                ' Ghostscript opens the files itself, so the path separators are the system's.
+                argHandles(i) = GCHandle.Alloc(StringToAnsiZ(args(i).Replace("\"c, Path.DirectorySeparatorChar)), GCHandleType.Pinned)
+                argPointers(i) = argHandles(i).AddrOfPinnedObject()
+            Next
+            Dim pointersHandle As GCHandle = GCHandle.Alloc(argPointers, GCHandleType.Pinned)
+            Dim stdinCallback As New StdioCallBack(AddressOf gsdll_stdin)
+            Dim stdoutCallback As New StdioCallBack(AddressOf gsdll_stdout)
+            Dim stderrCallback As New StdioCallBack(AddressOf gsdll_stderr)
+            Dim instance As IntPtr = IntPtr.Zero
+            Dim result As Integer = -1
+            Try
+                If gsapi_new_instance(instance, IntPtr.Zero) = 0 Then
+                    gsapi_set_stdio(instance, stdinCallback, stdoutCallback, stderrCallback)
+                    result = gsapi_init_with_args(instance, args.Length, pointersHandle.AddrOfPinnedObject())
+                    gsapi_exit(instance)
+                    gsapi_delete_instance(instance)
+                End If
+            Finally
+                pointersHandle.Free()
+                For Each argHandle As GCHandle In argHandles
+                    argHandle.Free()
+                Next
+                GC.KeepAlive(stdinCallback)
+                GC.KeepAlive(stdoutCallback)
+                GC.KeepAlive(stderrCallback)
+            End Try
+            ' -101 is Ghostscript's quit code, which it gives after a run that ends normally.
+            Return result = 0 OrElse result = -101
+        End Function
+
         Public Function StringToAnsiZ(ByVal str As String) As Byte()
             Dim i As Integer
             Dim lngLength As Integer
@@ -218,6 +273,8 @@ Partial Public Class Form1
 
     End Sub
 
+    Private Delegate Sub ChangedownloadProgressBarHandler(ByVal percentage As Integer)
+
     Private Sub OndownloadProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
         ' Invoke runs the update on the UI thread and blocks the worker until it finishes.
         Invoke(New ChangedownloadProgressBarHandler(AddressOf ChangedownloadProgressBar), _
@@ -228,6 +285,8 @@ Partial Public Class Form1
         ' The percentage must lie within the bar's Minimum..Maximum range, or the setter throws.
         prgSync.Value = percentage
     End Sub
+
+    Private Delegate Sub ChangeEverythingProgressHandler(ByVal onStep As Integer)
 
     Private Sub OnEverythingProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
         Invoke(New ChangeEverythingProgressHandler(AddressOf ChangeEverythingProgress), New Object() {e.ProgressPercentage})
@@ -282,6 +341,8 @@ Partial Public Class Form1
         End If
     End Sub
 
+    Private Delegate Sub ChangeSyncProgressBarHandler(ByVal percentage As Integer)
+
     Private Sub OnSyncProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
         Invoke(New ChangeSyncProgressBarHandler(AddressOf ChangeSyncProgressBar), _
                       New Object() {e.ProgressPercentage})
@@ -290,6 +351,8 @@ Partial Public Class Form1
     Private Sub ChangeSyncProgressBar(ByVal percentage As Integer)
         prgSync.Value = percentage
     End Sub
+
+    Private Delegate Sub ChangeDBProgressBarHandler(ByVal percentageState As Integer)
 
     Private Sub OnDBProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs)
         Invoke(New ChangeDBProgressBarHandler(AddressOf ChangeDBProgressBar), _
@@ -328,6 +391,8 @@ Partial Public Class Form1
 
     End Sub
 
+    Private Delegate Sub SetVolumeCallback(ByVal [text] As String)
+
     Private Sub SetVolume(ByVal [text] As String)
 
 
@@ -344,6 +409,8 @@ Partial Public Class Form1
 
     End Sub
 
+
+    Private Delegate Sub SetupSyncProgressCallback(ByVal [int] As Integer)
 
     Private Sub SetupSyncProgress(ByVal [int] As Integer)
 
@@ -365,6 +432,8 @@ Partial Public Class Form1
 
     End Sub
 
+    Private Delegate Sub SetupCreateProgressCallback(ByVal [int] As Integer)
+
     Private Sub SetupCreateProgress(ByVal [int] As Integer)
 
 
@@ -382,6 +451,8 @@ Partial Public Class Form1
         End If
 
     End Sub
+
+    Private Delegate Sub AddSyncCallback(ByVal [int] As Integer)
 
     Private Sub AddSyncProgress(ByVal [int] As Integer)
 
@@ -421,6 +492,8 @@ Partial Public Class Form1
 
     End Sub
 
+    Private Delegate Sub SetSyncCallback(ByVal [int] As Integer)
+
     Private Sub SetSyncProgress(ByVal [int] As Integer)
         If Me.prgSync.InvokeRequired Then
 
@@ -433,6 +506,8 @@ Partial Public Class Form1
         End If
 
     End Sub
+
+    Private Delegate Sub AddCreateCallback(ByVal [int] As Integer)
 
     Private Sub AddCreateProgress(ByVal [int] As Integer)
 
