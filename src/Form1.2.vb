@@ -18,6 +18,14 @@ Partial Public Class Form1
     Private Shared chartDBConn As New OleDbConnection()
 
     ''' <summary>
+    ''' PDFsharp reads a font's bytes through Windows GDI unless a resolver serves them, so the
+    ''' machine's fonts are handed to it once, before any PDF is drawn.
+    ''' </summary>
+    Shared Sub New()
+        GlobalFontSettings.FontResolver = New MachineFontResolver()
+    End Sub
+
+    ''' <summary>
     ''' Calling this while the connection is already open makes Open throw, so each initConn needs a
     ''' closeConn before the next one.
     ''' </summary>

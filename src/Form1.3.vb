@@ -656,6 +656,8 @@ Partial Public Class Form1
             syncWorker.WorkerReportsProgress = True
             AddHandler syncWorker.DoWork, AddressOf OnSyncWork
             AddHandler syncWorker.ProgressChanged, AddressOf OnSyncProgressChanged
+            ' Timer1_Tick turns the Sync bar back from marquee once syncWorker is idle.
+            Timer1.Enabled = True
 
             ' createWorker and queueDownloadWorker do not report progress, so no ProgressChanged
             ' handler is attached to them.

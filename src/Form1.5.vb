@@ -538,7 +538,8 @@ Partial Public Class Form1
 
 				' The download runs asynchronously but is polled every 100 ms, so this call blocks
 				' its thread. Errors from the async download are not raised here, so success is
-				' judged only by the file existing.
+				' judged by the file existing and not being empty: a failed request (404) leaves
+				' an empty file behind.
 				' Mono's WebClient runs the steps of an async download through the caller's
 				' synchronization context, which this loop blocks on the form's thread; without one
 				' they run on the thread pool.
@@ -554,7 +555,7 @@ Partial Public Class Form1
 			End Try
 		End If
 
-		If (My.Computer.FileSystem.FileExists(saveto)) Then
+		If My.Computer.FileSystem.FileExists(saveto) AndAlso My.Computer.FileSystem.GetFileInfo(saveto).Length > 0 Then
 			Return True
 		Else
 			Return False
