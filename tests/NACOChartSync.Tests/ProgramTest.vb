@@ -24,6 +24,7 @@ Public MustInherit Class ProgramTest
     End Sub
 
     Protected Sub ChooseVolumes(ByVal ParamArray boxes As CheckBox())
+        Harness.ClickLink(window.lblSettings)
         For Each box As CheckBox In boxes
             box.Checked = True
         Next

@@ -42,7 +42,6 @@ Public Class WindowTests
     <Test>
     Public Sub ChosenVolumesAreThereAfterARestart()
         window = Harness.StartProgram()
-        Harness.ClickLink(window.lblSettings)
         ChooseVolumes(window.chkSW, window.chkNE)
         Assert.That(My.Settings.SWSync AndAlso My.Settings.NESync AndAlso Not My.Settings.SCSync)
         Restart()
