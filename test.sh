@@ -12,7 +12,7 @@ dotnet build tests/NACOChartSync.Tests/NACOChartSync.Tests.vbproj -nologo -v qui
 runner="$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')/nunit.consolerunner/3.16.3/tools/nunit3-console.exe"
 results="$(mktemp -d)"
 status=0
-xvfb-run -a env MONO_IOMAP=all http_proxy=http://127.0.0.1:8091 \
+xvfb-run -a env XDG_DATA_HOME="$results/settings" MONO_IOMAP=all http_proxy=http://127.0.0.1:8091 \
   mono "$runner" tests/NACOChartSync.Tests/bin/Debug/net48/NACOChartSync.Tests.dll --noheader --work="$results" || status=$?
 run=$(grep -o '<test-run [^>]*>' "$results/TestResult.xml" || true)
 passed=$(echo "$run" | sed -n 's/.* passed="\([0-9]*\)".*/\1/p')

@@ -232,16 +232,13 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
          Global.System.Configuration.DefaultSettingValueAttribute("http://charts.example/tpp")> _
-        Public Property TPPSource() As String
+        Public ReadOnly Property TPPSource() As String
             Get
                 Return CType(Me("TPPSource"), String)
             End Get
-            Set(ByVal value As String)
-                Me("TPPSource") = value
-            End Set
         End Property
     End Class
 End Namespace

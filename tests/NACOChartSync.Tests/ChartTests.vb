@@ -61,6 +61,7 @@ Public Class ChartTests
         UpdateDatabase()
         ChooseVolumes(window.chkSW)
         SyncCharts()
+        Restart()
         Dim deleted As String = Path.Combine(Harness.SyncDir, "SW-4/AZ__SDL__AIRPORT DIAGRAM__[SCOTTSDALE].pdf")
         Dim emptied As String = Path.Combine(Harness.SyncDir, "SW-3/NM__ABQ__AIRPORT DIAGRAM__[ALBUQUERQUE INTL SUNPORT].pdf")
         File.Delete(deleted)

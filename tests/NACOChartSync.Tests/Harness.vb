@@ -24,7 +24,14 @@ Public Module Harness
         If Directory.Exists(Work) Then Directory.Delete(Work, True)
         CopyFolder(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "site"), Site)
         File.Delete(DatabaseFile)
-        My.MySettings.Default.Reset()
+        ' The settings of a new user: test.sh keeps the run's settings in a folder of its own.
+        Dim settingsStore As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
+        If settingsStore.StartsWith(Path.GetTempPath()) AndAlso Directory.Exists(settingsStore) Then
+            Directory.Delete(settingsStore, True)
+            My.MySettings.Default.Reload()
+        Else
+            My.MySettings.Default.Reset()
+        End If
         My.MySettings.Default.SyncDirectory = SyncDir
         My.MySettings.Default.AirportSyncDirectory = OutputDir
         SyncLock Messages
