@@ -65,9 +65,13 @@ Public Module WebSites
                 body = Encoding.ASCII.GetBytes("Not found")
                 status = "404 Not Found"
             End If
-            Dim head As Byte() = Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Length: " & body.Length & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+            Dim head As Byte() = Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Length: " & body.Length & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & "Connection: close" & vbCrLf & "Proxy-Connection: close" & vbCrLf & vbCrLf)
             stream.Write(head, 0, head.Length)
             If Not requestLine.StartsWith("HEAD ") Then stream.Write(body, 0, body.Length)
+            ' A graceful close: the client reads the whole answer before the connection ends.
+            client.Client.Shutdown(SocketShutdown.Send)
+            Do While stream.Read(body, 0, body.Length) > 0
+            Loop
         End Using
     End Sub
 End Module
