@@ -31,7 +31,9 @@ Partial Public Class Form1
         End If
 
         If Not createWorker.IsBusy Then
-            Do While queueDownloadWorker.IsBusy Or syncWorker.IsBusy
+            ' The queue ends once it has started the last download, so the downloads still
+            ' running are waited for as well.
+            Do While queueDownloadWorker.IsBusy Or syncWorker.IsBusy Or activeDownloads > 0
                 System.Threading.Thread.Sleep(500)
             Loop
             everythingWorker.ReportProgress(3)
@@ -77,7 +79,7 @@ Partial Public Class Form1
             _poolDownload.Release()
             Dim singleDownload As BackgroundWorker = New BackgroundWorker()
             AddHandler singleDownload.DoWork, AddressOf OnDownloaderWork
-            activeDownloads += 1
+            Interlocked.Increment(activeDownloads)
             _poolDownload.WaitOne()
             singleDownload.RunWorkerAsync()
             ' This waits for the Release in OnDownloaderWork, which comes after the new worker has
@@ -479,7 +481,7 @@ Partial Public Class Form1
 
         _poolDownloadQueue.Release()
         ' Decrementing here frees a slot for the next download in the queue loop.
-        activeDownloads -= 1
+        Interlocked.Decrement(activeDownloads)
 
     End Sub
     Private Sub OnDownloadWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
