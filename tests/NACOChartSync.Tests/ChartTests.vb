@@ -152,14 +152,11 @@ Public Class ChartTests
         ChooseVolumes(window.chkSW)
         Dim boxesSeen As New HashSet(Of String)
         Dim linksDisabled As Boolean = False
+        For Each box As GroupBox In {window.boxDBUpdate, window.boxSync, window.boxCreate}
+            AddHandler box.VisibleChanged, Sub(sender, e) If CType(sender, GroupBox).Visible Then boxesSeen.Add(CType(sender, GroupBox).Name)
+        Next
+        AddHandler window.lblDatabase.EnabledChanged, Sub(sender, e) linksDisabled = linksDisabled OrElse Not window.lblDatabase.Enabled
         Harness.ClickLink(window.lblEverything)
-        Harness.Pump(Function()
-                         For Each box As GroupBox In {window.boxDBUpdate, window.boxSync, window.boxCreate}
-                             If box.Visible Then boxesSeen.Add(box.Name)
-                         Next
-                         linksDisabled = linksDisabled OrElse Not window.lblDatabase.Enabled
-                         Return Not Harness.Worker(window, "everythingWorker").IsBusy
-                     End Function)
         Harness.WaitIdle(window)
         Assert.That(boxesSeen, [Is].EquivalentTo({"boxDBUpdate", "boxSync", "boxCreate"}))
         Assert.That(linksDisabled)

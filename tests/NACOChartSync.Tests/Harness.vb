@@ -84,7 +84,7 @@ Public Module Harness
         Return CType(GetType(Form1).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(window), ComponentModel.BackgroundWorker)
     End Function
 
-    ''' <summary>Waits until the window's workers are all idle.</summary>
+    ''' <summary>Waits until the window's workers and downloads are all done.</summary>
     Public Sub WaitIdle(ByVal window As Form1)
         Dim names As String() = {"dbWorker", "syncWorker", "queueDownloadWorker", "createWorker", "everythingWorker"}
         Pump(Function() names.All(Function(n) Worker(window, n) Is Nothing OrElse Not Worker(window, n).IsBusy) AndAlso CInt(GetType(Form1).GetField("activeDownloads", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(window)) = 0)

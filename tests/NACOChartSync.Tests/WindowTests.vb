@@ -12,17 +12,14 @@ Public Class WindowTests
         Assert.That(My.Settings.LastTPPSyncVersion, [Is].EqualTo("2612"))
     End Sub
 
-    <Test>
-    Public Sub StartWithoutAnUpdateFileSaysSoAndCloses()
-        File.Delete(Path.Combine(Harness.Site, Harness.UpdateFile))
-        window = Harness.StartProgram()
-        Harness.Pump(Function() window.IsDisposed OrElse Not window.Visible)
-        Assert.That(Harness.MessageShown("Error: Cannot get current version information"))
-    End Sub
-
-    <Test>
-    Public Sub StartWithAnUpdateFileLackingLastTPPSaysSoAndCloses()
-        Harness.EditSite(Harness.UpdateFile, Function(text) text.Replace("<LastTPP version=""2612"" />", ""))
+    <TestCase(False, TestName:="StartWithoutAnUpdateFileSaysSoAndCloses")>
+    <TestCase(True, TestName:="StartWithAnUpdateFileLackingLastTPPSaysSoAndCloses")>
+    Public Sub StartWithoutVersionInformationSaysSoAndCloses(ByVal updateFileThere As Boolean)
+        If updateFileThere Then
+            Harness.EditSite(Harness.UpdateFile, Function(text) text.Replace("<LastTPP version=""2612"" />", ""))
+        Else
+            File.Delete(Path.Combine(Harness.Site, Harness.UpdateFile))
+        End If
         window = Harness.StartProgram()
         Harness.Pump(Function() window.IsDisposed OrElse Not window.Visible)
         Assert.That(Harness.MessageShown("Error: Cannot get current version information"))
