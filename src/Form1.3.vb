@@ -374,8 +374,9 @@ Partial Public Class Form1
         chartDBCmd.Parameters("uniqID").Value = uniqID
 
         ' ExecuteScalar yields the first column, Volume. Only its first two characters are
-        ' compared, e.g. "SW" matches a stored Volume that begins "SW".
-        If Convert.ToString(chartDBCmd.ExecuteScalar()).Substring(0, 2) = volume Then
+        ' compared, e.g. "SW" matches a stored Volume that begins "SW"; a missing row or a shorter
+        ' Volume gives fewer and does not match.
+        If Microsoft.VisualBasic.Left(Convert.ToString(chartDBCmd.ExecuteScalar()), 2) = volume Then
             Return True
         End If
         Return False

@@ -93,10 +93,11 @@ Partial Public Class Form1
         Dim PRC As String = Nothing
         SetupCreateProgress(createdVolumeCount(volume))
 
-        ' A volume is only built when it has no downloads still needed.
+        ' A volume is only built when it has no downloads still needed, and the MOBI only from
+        ' the HTML that makePNG wrote.
         If PRCCount = 0 Then
             PRC = makePNG(volume)
-            createMOBIDoc(PRC)
+            If PRC IsNot Nothing Then createMOBIDoc(PRC)
         End If
     End Sub
     Private Sub OnCreateWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
@@ -205,6 +206,7 @@ Partial Public Class Form1
             Loop
             unsyncedAirportReader.Close()
         Catch ex As Exception
+            If unsyncedAirportReader IsNot Nothing Then unsyncedAirportReader.Close()
             overallSuccess = False
             Return overallSuccess
         End Try
@@ -272,8 +274,8 @@ Partial Public Class Form1
         chartDBCmd.Parameters.Add("volume", OleDbType.VarChar, 255)
         chartDBCmd.Parameters("volume").Value = volumeName
 
+        Dim availableAirportReader As OleDbDataReader = Nothing
         Try
-            Dim availableAirportReader As OleDbDataReader
             Dim availableAirportID As String
             availableAirportReader = chartDBCmd.ExecuteReader()
             Do While availableAirportReader.Read()
@@ -285,6 +287,7 @@ Partial Public Class Form1
             Loop
             availableAirportReader.Close()
         Catch ex As Exception
+            If availableAirportReader IsNot Nothing Then availableAirportReader.Close()
             Dim emptyString As String = Nothing
             Return emptyString
         End Try
@@ -395,9 +398,9 @@ Partial Public Class Form1
 
         i = 6
         ' l is the page number printed for the first chart, and each entry adds that file's page
-        ' count. "/" is floating-point division, and the result is rounded when stored in the
-        ' Integer.
-        l = (1 + (((pagelist.Keys.Count + i) / 50)) + 1)
+        ' count. "\" is integer division, so the 44 entries below the title on the first page and
+        ' every further 50 add one contents page.
+        l = (1 + (((pagelist.Keys.Count + i) \ 50)) + 1)
 
         For Each s As String In pagelist.Keys
             Dim tocEntry As String = (pagelist.IndexOfKey(s) + 1) & ". " + s
@@ -422,9 +425,9 @@ Partial Public Class Form1
             ' 0.
             If i = 50 Then
                 page = brochureSheet.AddPage()
-                gfx = PdfSharp.Drawing.XGraphics.FromPdfPage(page)
                 page.Width = landscapeWidth
                 page.Height = landscapeHeight
+                gfx = PdfSharp.Drawing.XGraphics.FromPdfPage(page)
                 i = 0
             End If
         Next

@@ -471,27 +471,35 @@ Partial Public Class Form1
 		sqlUpdate = "SELECT Charts.pdfName, Charts.CustomFileName, [Volume] FROM Airports, Charts, Cities WHERE [lastDownload]='0' AND [Airports].[AlNum]=[Charts].[alNum] AND [Airports].[CityName]=[Cities].[CityName] AND [Airports].[State]=[Cities].[State] AND [Volume] LIKE @volume + '%'"
 
 		' _poolSync lets only one volume query run at a time. downloadList is only added to while
-		' _poolDownload is held.
+		' _poolDownload is held. Both are released, and the reader closed, even when the query or
+		' an Add throws.
 		_poolSync.WaitOne()
+		Try
+			chartDBCmd = New OleDbCommand
+			chartDBCmd.Connection = chartDBConn
+			chartDBCmd.CommandText = sqlUpdate
+			chartDBCmd.Parameters.Add("volume", Data.OleDb.OleDbType.VarChar, 255)
+			chartDBCmd.Parameters.Item("volume").Value = volume
+			Dim chartDBReader As OleDbDataReader = chartDBCmd.ExecuteReader
+			Try
+				SetVolume(volume)
 
-		chartDBCmd = New OleDbCommand
-		chartDBCmd.Connection = chartDBConn
-		chartDBCmd.CommandText = sqlUpdate
-		chartDBCmd.Parameters.Add("volume", Data.OleDb.OleDbType.VarChar, 255)
-		chartDBCmd.Parameters.Item("volume").Value = volume
-		Dim chartDBReader As OleDbDataReader = chartDBCmd.ExecuteReader
-		SetVolume(volume)
-
-		While chartDBReader.Read
-			_poolDownload.WaitOne()
-			' The key is Volume\CustomFileName and the value is the source pdf name. Add raises an
-			' error on a key already in the list.
-			downloadList.Add(chartDBReader.GetString(2) + "\" + chartDBReader.GetString(1), chartDBReader.GetString(0))
-			_poolDownload.Release()
-		End While
-
-		chartDBReader.Close()
-		_poolSync.Release()
+				While chartDBReader.Read
+					_poolDownload.WaitOne()
+					Try
+						' The key is Volume\CustomFileName and the value is the source pdf name. Add
+						' raises an error on a key already in the list.
+						downloadList.Add(chartDBReader.GetString(2) + "\" + chartDBReader.GetString(1), chartDBReader.GetString(0))
+					Finally
+						_poolDownload.Release()
+					End Try
+				End While
+			Finally
+				chartDBReader.Close()
+			End Try
+		Finally
+			_poolSync.Release()
+		End Try
 		Return True
 
 	End Function
@@ -536,20 +544,27 @@ Partial Public Class Form1
 				Catch ex As Exception
 				End Try
 
-				' The download runs asynchronously but is polled every 100 ms, so this call blocks
-				' its thread. Errors from the async download are not raised here, so success is
-				' judged by the file existing and not being empty: a failed request (404) leaves
-				' an empty file behind.
+				' The download runs asynchronously but is polled every 100 ms until its completed
+				' event arrives, so this call blocks its thread. An error from the async download
+				' (a failed request, a connection dropped partway) comes with that event, and the
+				' partial or empty file it left is deleted; a file left empty also counts as
+				' failed.
 				' Mono's WebClient runs the steps of an async download through the caller's
 				' synchronization context, which this loop blocks on the form's thread; without one
 				' they run on the thread pool.
+				Dim downloadResult As AsyncCompletedEventArgs = Nothing
+				AddHandler myWebClient.DownloadFileCompleted, Sub(sender, e) downloadResult = e
 				Dim callerContext As SynchronizationContext = SynchronizationContext.Current
 				SynchronizationContext.SetSynchronizationContext(Nothing)
 				myWebClient.DownloadFileAsync(New System.Uri(location), saveto)
 				SynchronizationContext.SetSynchronizationContext(callerContext)
-				While myWebClient.IsBusy
+				While downloadResult Is Nothing
 					System.Threading.Thread.Sleep(100)
 				End While
+				If downloadResult.Error IsNot Nothing Then
+					deleteFile(saveto)
+					Return False
+				End If
 			Catch ex As Exception
 				Return False
 			End Try
@@ -626,6 +641,7 @@ Partial Public Class Form1
 				My.Settings.TPPSyncLocation = tppDoc("TPP").Attributes("location").InnerText
 				My.Settings.TPPSyncVersion = tppDoc("TPP").Attributes("version").InnerText
 			Else
+				deleteFile(savedFile)
 				Return False
 			End If
 
@@ -636,6 +652,7 @@ Partial Public Class Form1
 				My.Settings.AFDSyncLocation = afdDoc("AFD").Attributes("location").InnerText
 				My.Settings.AFDSyncVersion = afdDoc("AFD").Attributes("version").InnerText
 			Else
+				deleteFile(savedFile)
 				Return False
 			End If
 
@@ -645,6 +662,7 @@ Partial Public Class Form1
 				lastDoc.LoadXml(lastTPP.Current.OuterXml())
 				My.Settings.LastTPPSyncVersion = lastDoc("LastTPP").Attributes("version").InnerText
 			Else
+				deleteFile(savedFile)
 				Return False
 			End If
 			' Settings are saved only when TPP, AFD and LastTPP are all present. An earlier return
@@ -653,6 +671,7 @@ Partial Public Class Form1
 			deleteFile(savedFile)
 			Return True
 		End If
+		deleteFile(savedFile)
 		Return False
 	End Function
 

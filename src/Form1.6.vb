@@ -37,7 +37,7 @@ Partial Public Class Form1
             Public intRevisionDate As Integer
         End Structure
 
-        Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByVal dest As IntPtr, ByVal source As IntPtr, ByVal bytes As Long)
+        Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByVal dest As IntPtr, ByVal source As IntPtr, ByVal bytes As IntPtr)
 
         ''' <summary>
         ''' gsdll32.dll is a 32-bit library, so these entry points load only when the process runs
@@ -715,6 +715,7 @@ Partial Public Class Form1
         ' Closing the writer also closes the stream under it.
         swHTML.Close()
         fsHTML.Close()
+        myPDFin.Close()
         Return (False)
     End Function
 

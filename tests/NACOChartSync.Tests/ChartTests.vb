@@ -90,6 +90,56 @@ Public Class ChartTests
         Assert.That(File.Exists(Path.Combine(Harness.SyncDir, "SW-4/AZ__PHX__EAGUL SEVEN__[PHOENIX SKY HARBOR INTL].pdf")))
     End Sub
 
+    ''' <summary>
+    ''' Runs the action with every web request answered by a server that breaks off each answer
+    ''' partway, as a dropped connection does.
+    ''' </summary>
+    Private Sub WithDownloadsBrokenOff(ByVal action As Action)
+        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        server.Start()
+        Dim answering As New Threading.Thread(
+            Sub()
+                Try
+                    Do
+                        Using client As Net.Sockets.TcpClient = server.AcceptTcpClient()
+                            Dim reader As New StreamReader(client.GetStream())
+                            Do While reader.ReadLine() <> ""
+                            Loop
+                            Dim answer As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Transfer-Encoding: chunked" & vbCrLf & vbCrLf & "1000" & vbCrLf & "%PDF-1.4 broken off")
+                            client.GetStream().Write(answer, 0, answer.Length)
+                        End Using
+                    Loop
+                Catch ex As Net.Sockets.SocketException
+                    ' The server was stopped.
+                End Try
+            End Sub)
+        answering.IsBackground = True
+        answering.Start()
+        Dim proxy As Net.IWebProxy = Net.WebRequest.DefaultWebProxy
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & CType(server.LocalEndpoint, Net.IPEndPoint).Port)
+        Try
+            action()
+        Finally
+            Net.WebRequest.DefaultWebProxy = proxy
+            server.Stop()
+        End Try
+    End Sub
+
+    <Test>
+    Public Sub SyncChartsCountsNoBrokenOffDownload()
+        window = Harness.StartProgram()
+        UpdateDatabase()
+        ChooseVolumes(window.chkSW)
+        WithDownloadsBrokenOff(AddressOf SyncCharts)
+        Assert.That(Harness.FilesUnder(Harness.SyncDir), [Is].Empty)
+        Assert.That(Harness.Query("SELECT DISTINCT lastDownload FROM Charts"), [Is].EqualTo({"0"}))
+        ' The failed downloads stay queued, so the next run (Magic: Sync Charts stays disabled
+        ' after a failed download) meets them when it queues the volume again, and still ends.
+        Harness.ClickLink(window.lblEverything)
+        Harness.WaitIdle(window)
+        Assert.That(window.boxWelcome.Visible)
+    End Sub
+
     ''' <summary>The text that each page of the PDF shows, in page order.</summary>
     Private Function PageTexts(ByVal document As PdfDocument) As String()
         Return document.Pages.Cast(Of PdfPage).Select(Function(page) String.Join(" ", ContentReader.ReadContent(page).OfType(Of COperator).Where(Function(op) op.OpCode.Name = "Tj").Select(Function(op) CType(op.Operands(0), CString).Value))).ToArray()
@@ -126,6 +176,42 @@ Public Class ChartTests
             Assert.That(Bookmarks(outlines(1)).Select(Function(o) o.Elements.GetString("/Title")), [Is].EqualTo({"[APD] AIRPORT DIAGRAM", "[DP] BRUSR ONE", "[STAR] EAGUL SIX"}))
         End Using
         Assert.That(Harness.Query("SELECT AirportID FROM Airports WHERE synced ORDER BY 1"), [Is].EqualTo({"ABQ", "PHX", "SDL"}))
+    End Sub
+
+    ''' <summary>The lines that the program drew on a page, read back through its fonts' ToUnicode maps.</summary>
+    Private Function DrawnLines(ByVal page As PdfPage) As String()
+        Dim characters As New Dictionary(Of Integer, Char)
+        Dim fonts As PdfDictionary = page.Resources.Elements.GetDictionary("/Font")
+        For Each font As String In fonts.Elements.Keys
+            Dim map As String = Text.Encoding.ASCII.GetString(fonts.Elements.GetDictionary(font).Elements.GetDictionary("/ToUnicode").Stream.UnfilteredValue)
+            For Each range As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(map, "<(\w+)><\w+><(\w+)>")
+                characters(Convert.ToInt32(range.Groups(1).Value, 16)) = ChrW(Convert.ToInt32(range.Groups(2).Value, 16))
+            Next
+        Next
+        Return ContentReader.ReadContent(page).OfType(Of COperator).Where(Function(op) op.OpCode.Name = "Tj").Select(
+            Function(op)
+                Dim glyphs As String = CType(op.Operands(0), CString).Value
+                Return New String(Enumerable.Range(0, glyphs.Length \ 2).Select(Function(n) characters(AscW(glyphs(2 * n)) * 256 + AscW(glyphs(2 * n + 1)))).ToArray())
+            End Function).ToArray()
+    End Function
+
+    <Test>
+    Public Sub CreateGroupsNumbersTheContentsByTheChartPages()
+        ' Twenty more Phoenix charts make 25 entries, which still fit on one contents page.
+        Dim records As String = String.Concat(Enumerable.Range(1, 20).Select(Function(n) "<record><chart_code>IAP</chart_code><chart_name>VISUAL RWY " & n.ToString("00") & "</chart_name><useraction></useraction><pdf_name>00322IL8.PDF</pdf_name><bvsection>SW</bvsection><bvpage>1</bvpage><procuid>" & (500 + n) & "</procuid></record>"))
+        Harness.EditSite(Harness.Metafile, Function(metafile) New Text.RegularExpressions.Regex("(?=</airport_name>)").Replace(metafile, records, 1))
+        window = Harness.StartProgram()
+        UpdateDatabase()
+        ChooseVolumes(window.chkSW)
+        SyncCharts()
+        CreateGroups()
+        Using group As PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(Path.Combine(Harness.OutputDir, groupsOfSW(1)), PdfSharp.Pdf.IO.PdfDocumentOpenMode.ReadOnly)
+            Dim entries As String() = DrawnLines(group.Pages(0)).Where(Function(line) Char.IsDigit(line(0))).ToArray()
+            Assert.That(group.PageCount, [Is].EqualTo(27))
+            Assert.That(entries.Length, [Is].EqualTo(25))
+            Assert.That(entries.First(), Does.StartWith("1. [APD] AIRPORT DIAGRAM.").And.EndWith(".2"))
+            Assert.That(entries.Last(), Does.StartWith("25. [STAR] EAGUL SIX.").And.EndWith(".27"))
+        End Using
     End Sub
 
     <Test>
