@@ -240,9 +240,12 @@ Partial Public Class Form1
             deleteAirport(airportID)
             If doesChartExist(uniqID) Then
                 ' The revision is compared as a string. A differing revision goes through
-                ' updateChartSQL with synced False. An equal one only clears the withdrawn flag.
+                ' updateChartSQL with synced False, clears the withdrawn flag and is downloaded
+                ' again. An equal one only clears the withdrawn flag.
                 If isChartCurrent(uniqID, chartLastRev) = False Then
                     updateChartSQL(alNum, chartLastRev, False, uniqID, outputfile)
+                    updateUnRemovedStatus(uniqID, chartLastRev)
+                    updateDownloadedChart(outputfile, "0")
                 Else
                     updateUnRemovedStatus(uniqID, chartLastRev)
                 End If

@@ -77,7 +77,8 @@ Public Class ChartTests
         UpdateDatabase()
         ChooseVolumes(window.chkSW)
         SyncCharts()
-        ' The next cycle withdraws Scottsdale's airport diagram, and EAGUL SEVEN replaces EAGUL SIX.
+        ' The next cycle withdraws Scottsdale's airport diagram, EAGUL SEVEN replaces EAGUL SIX, and
+        ' BRUSR ONE's record says it changed (C).
         Harness.EditSite(Harness.Metafile, Function(text) text.Replace("<useraction></useraction>" & vbLf & "          <pdf_name>00897AD.PDF", "<useraction>D</useraction>" & vbLf & "          <pdf_name>00897AD.PDF").Replace("EAGUL SIX</chart_name>", "EAGUL SEVEN</chart_name>").Replace("<procuid>105<", "<procuid>205<").Replace("2613", "2614"))
         Harness.EditSite(Harness.UpdateFile, Function(text) text.Replace("2613", "2614").Replace("LastTPP version=""2612""", "LastTPP version=""2613"""))
         Directory.Move(Path.Combine(Harness.Site, "charts.example/tpp/2613"), Path.Combine(Harness.Site, "charts.example/tpp/2614"))
@@ -88,6 +89,8 @@ Public Class ChartTests
         Assert.That(File.Exists(Path.Combine(Harness.SyncDir, "SW-4/AZ__SDL__RNAV (GPS) RWY 03__[SCOTTSDALE].pdf")))
         Assert.That(File.Exists(Path.Combine(Harness.SyncDir, "SW-4/AZ__PHX__EAGUL SIX__[PHOENIX SKY HARBOR INTL].pdf")), [Is].False)
         Assert.That(File.Exists(Path.Combine(Harness.SyncDir, "SW-4/AZ__PHX__EAGUL SEVEN__[PHOENIX SKY HARBOR INTL].pdf")))
+        Assert.That(File.Exists(Path.Combine(Harness.SyncDir, "SW-4/AZ__PHX__BRUSR ONE__[PHOENIX SKY HARBOR INTL].pdf")))
+        Assert.That(Harness.Query("SELECT lastDownload FROM Charts WHERE uniqID = 'KPHX_104_1001_00322BRUSR.PDF'"), [Is].EqualTo({"2614"}))
     End Sub
 
     ''' <summary>
