@@ -58,25 +58,25 @@ Partial Public Class Form1
 				updateCity(cityName, volume, stateCode)
 				Dim xmlChartStream As New StringReader(cityList.Current.OuterXml.ToString)
 				Dim xmlChartDoc As New XPathDocument(xmlChartStream)
-				Dim nav3 As XPathNavigator = xmlChartDoc.CreateNavigator()
-				Dim airportList As XPathNodeIterator = nav3.Select("//airport_name")
+				Dim airportNav As XPathNavigator = xmlChartDoc.CreateNavigator()
+				Dim airportList As XPathNodeIterator = airportNav.Select("//airport_name")
 
 				Do While airportList.MoveNext()
 
 					Dim airportDoc As New XmlDocument()
 					airportDoc.LoadXml(airportList.Current.OuterXml())
-					Dim airportName As String = airportDoc("airport_name").Attributes("apt_ident").InnerText
-					Dim airportID As String = airportDoc("airport_name").Attributes("ID").InnerText
+					Dim airportID As String = airportDoc("airport_name").Attributes("apt_ident").InnerText
+					Dim airportName As String = airportDoc("airport_name").Attributes("ID").InnerText
 					Dim icaoIdent As String = airportDoc("airport_name").Attributes("icao_ident").InnerText
 					Dim alnumIdent As String = airportDoc("airport_name").Attributes("alnum").InnerText
 
-					updateAirport(alnumIdent, airportName, airportID, icaoIdent, cityName, stateCode)
+					updateAirport(alnumIdent, airportID, airportName, icaoIdent, cityName, stateCode)
 					Dim xmlChartStream1 As New StringReader(airportList.Current.OuterXml.ToString)
 					Dim xmlChartDoc1 As New XPathDocument(xmlChartStream1)
-					Dim nav2 As XPathNavigator = xmlChartDoc1.CreateNavigator()
+					Dim chartNav As XPathNavigator = xmlChartDoc1.CreateNavigator()
 					' "//record" is likewise limited to the current airport because it runs on a
 					' document built from that airport's XML alone.
-					Dim chartList As XPathNodeIterator = nav2.Select("//record")
+					Dim chartList As XPathNodeIterator = chartNav.Select("//record")
 
 					Do While chartList.MoveNext()
 						Dim chartDoc As New XmlDocument()
@@ -90,15 +90,15 @@ Partial Public Class Form1
 						Dim bvsection As String = chartDoc("record")("bvsection").InnerText
 						lastState = stateCode
 						lastCity = cityName
-						' This name is the chart's key in Charts and its file name under the
-						' volume folder. For example, idents A, 12 and B with pdf P.PDF give
-						' "A_12_B_P.PDF".
-						Dim customFileName As String = icaoIdent + "_" + procuid + "_" + alnumIdent + "_" + pdf_name
+						' This name is the chart's key (uniqID) in Charts. For example, idents
+						' A, 12 and B with pdf P.PDF give "A_12_B_P.PDF".
+						Dim uniqID As String = icaoIdent + "_" + procuid + "_" + alnumIdent + "_" + pdf_name
 
-						' Slashes in the chart name and airport ID become dashes so they do not
-						' add folder levels to the saved name.
-						Dim SaveChartName As String = stateCode + "__" + airportName + "__" + chart_name.Replace("/", "-") + "__[" + airportID.Replace("/", "-") + "].pdf"
-						updateChart(procuid, pdf_name, chart_name, chart_code, alnumIdent, useraction, airportName, cycleCode, customFileName, SaveChartName)
+						' The chart's file name under the volume folder (CustomFileName). Slashes
+						' in the chart name and airport name become dashes so they do not add
+						' folder levels to the saved name.
+						Dim SaveChartName As String = stateCode + "__" + airportID + "__" + chart_name.Replace("/", "-") + "__[" + airportName.Replace("/", "-") + "].pdf"
+						updateChart(procuid, pdf_name, chart_name, chart_code, alnumIdent, useraction, airportID, cycleCode, uniqID, SaveChartName)
 					Loop
 				Loop
 			Loop
