@@ -177,13 +177,12 @@ Partial Public Class Form1
         'This SQL statement will return a list of airports that need to be linked charts still. The list will be grouped
         'so that we can loop through the airports producing a single airport chart per airport.
         Dim unsyncedAirportSQL As String = "SELECT DISTINCT [AirportID], [AirportName], [Cities].[CityName], [Cities].[State], [Volume] FROM Airports, Charts, Cities WHERE [Airports].[AlNum]=[Charts].[alNum] AND [Airports].[CityName]=[Cities].[CityName] AND [Airports].[State]=[Cities].[State] AND [Airports].[synced]=False ORDER BY [AirportID]"
-        Dim airportID As Hashtable = New Hashtable
         Dim airportName As Hashtable = New Hashtable
+        Dim airportCity As Hashtable = New Hashtable
         Dim airportState As Hashtable = New Hashtable
         Dim airportVolume As Hashtable = New Hashtable
         Dim unsyncedAirportReader As OleDbDataReader
         Dim airportCount As Integer
-        Dim overallSuccess As Boolean
         Dim loopAirport As Hashtable
 
 
@@ -193,43 +192,41 @@ Partial Public Class Form1
         chartDBCmd.CommandText = unsyncedAirportSQL
         Try
             unsyncedAirportReader = chartDBCmd.ExecuteReader()
-            ' Columns are AirportID, AirportName, CityName, State, Volume. Keyed by AirportID,
-            ' airportID holds the airport name and airportName holds the city. A repeated
-            ' AirportID overwrites the earlier row, and Hashtable does not keep the ORDER BY
-            ' order.
+            ' Columns are AirportID, AirportName, CityName, State, Volume, each table keyed by
+            ' AirportID. A repeated AirportID overwrites the earlier row, and Hashtable does not
+            ' keep the ORDER BY order.
             Do While unsyncedAirportReader.Read()
                 Dim loopAirportID As String = unsyncedAirportReader.GetString(0)
-                airportID.Item(loopAirportID) = unsyncedAirportReader.GetString(1)
-                airportName.Item(loopAirportID) = unsyncedAirportReader.GetString(2)
+                airportName.Item(loopAirportID) = unsyncedAirportReader.GetString(1)
+                airportCity.Item(loopAirportID) = unsyncedAirportReader.GetString(2)
                 airportState.Item(loopAirportID) = unsyncedAirportReader.GetString(3)
                 airportVolume.Item(loopAirportID) = unsyncedAirportReader.GetString(4)
             Loop
             unsyncedAirportReader.Close()
         Catch ex As Exception
             If unsyncedAirportReader IsNot Nothing Then unsyncedAirportReader.Close()
-            overallSuccess = False
-            Return overallSuccess
+            Return False
         End Try
 
         loopAirport = New Hashtable()
         airportCount = 0
-        For Each airportTemp As String In airportID.Keys
+        For Each airportID As String In airportName.Keys
             airportCount = airportCount + 1
-            Dim loopPages As SortedList = mergeDocs(airportTemp)
+            Dim loopPages As SortedList = mergeDocs(airportID)
 
             'Check to see if create is necessary. We'll do mergeDocs()
             If loopPages.Count > 0 Then
                 'loopPages contains all of the type of charts that we need to make for this airport, but not all of the files.
-                loopAirport.Item(airportTemp) = airportID.Item(airportTemp)
+                loopAirport.Item(airportID) = airportName.Item(airportID)
                 ' A Nothing result means a chart file could not be opened and was deleted, so the
                 ' airport is skipped and stays unsynced.
-                Dim createdPDF As String = createContentPDF(loopPages, airportTemp, airportID.Item(airportTemp).ToString(), airportName.Item(airportTemp).ToString(), airportState.Item(airportTemp).ToString())
+                Dim createdPDF As String = createContentPDF(loopPages, airportID, airportName.Item(airportID).ToString(), airportCity.Item(airportID).ToString(), airportState.Item(airportID).ToString())
 
                 ' In Visual Basic, comparing a string with Nothing treats Nothing as "", so an
                 ' empty path is also skipped.
                 If createdPDF <> Nothing Then
                     'Main loop here to do the page merging. This parts ugly, but it's all we've got now.
-                    Dim outputFile As String = My.Settings.AirportSyncDirectory & "\" & airportVolume.Item(airportTemp).ToString() & "\" & airportState.Item(airportTemp).ToString() & "__" & airportTemp & "__" & "[" & airportID.Item(airportTemp).ToString().Replace("/", "-") & "]" & ".pdf"
+                    Dim outputFile As String = My.Settings.AirportSyncDirectory & "\" & airportVolume.Item(airportID).ToString() & "\" & airportState.Item(airportID).ToString() & "__" & airportID & "__" & "[" & airportName.Item(airportID).ToString().Replace("/", "-") & "]" & ".pdf"
                     Dim outputDirectory = Path.GetDirectoryName(outputFile)
                     ' The contents page is added after createContentPDF so it does not list
                     ' itself. BookmarkPDFDoc points the Contents bookmark at page 0, so this key
@@ -240,11 +237,11 @@ Partial Public Class Form1
                         My.Computer.FileSystem.CreateDirectory(outputDirectory)
                     End If
                     If MergePDFDocs(loopPages, outputFile) Then
-                        BookmarkPDFDoc(outputFile, loopPages, airportTemp, airportID.Item(airportTemp).ToString(), airportName.Item(airportTemp).ToString(), airportState.Item(airportTemp).ToString())
-                        updateSyncedAirport(airportTemp, True)
+                        BookmarkPDFDoc(outputFile, loopPages, airportID, airportName.Item(airportID).ToString(), airportCity.Item(airportID).ToString(), airportState.Item(airportID).ToString())
+                        updateSyncedAirport(airportID, True)
                     ElseIf MergePDFDocs(loopPages, outputFile) Then
-                        BookmarkPDFDoc(outputFile, loopPages, airportTemp, airportID.Item(airportTemp).ToString(), airportName.Item(airportTemp).ToString(), airportState.Item(airportTemp).ToString())
-                        updateSyncedAirport(airportTemp, True)
+                        BookmarkPDFDoc(outputFile, loopPages, airportID, airportName.Item(airportID).ToString(), airportCity.Item(airportID).ToString(), airportState.Item(airportID).ToString())
+                        updateSyncedAirport(airportID, True)
                     End If
                     deleteFile(createdPDF)
                 End If
@@ -258,10 +255,10 @@ Partial Public Class Form1
 
         'Find all the applicable airports first.
         Dim availableAirportSQL As String = "SELECT DISTINCT [AirportID], [AirportName], [Cities].[CityName], [Cities].[State], [Volume] FROM Airports, Charts, Cities WHERE [Airports].[AlNum]=[Charts].[alNum] AND [Airports].[CityName]=[Cities].[CityName] AND [Airports].[State]=[Cities].[State] AND [Airports].[synced]=True AND [Volume] LIKE @volume + '%' ORDER BY [AirportID] ASC"
-        Dim AirportID As Hashtable = New Hashtable()
         Dim airportName As Hashtable = New Hashtable()
+        Dim airportCity As Hashtable = New Hashtable()
         Dim airportCount As Integer
-        Dim airports As SortedList
+        Dim airportPages As SortedList
         Dim airportState As Hashtable = New Hashtable
         Dim airportVolume As Hashtable = New Hashtable
 
@@ -280,16 +277,15 @@ Partial Public Class Form1
             availableAirportReader = chartDBCmd.ExecuteReader()
             Do While availableAirportReader.Read()
                 availableAirportID = availableAirportReader.GetString(0)
-                AirportID.Item(availableAirportID) = availableAirportReader.GetString(1)
-                airportName.Item(availableAirportID) = availableAirportReader.GetString(2)
+                airportName.Item(availableAirportID) = availableAirportReader.GetString(1)
+                airportCity.Item(availableAirportID) = availableAirportReader.GetString(2)
                 airportState.Item(availableAirportID) = availableAirportReader.GetString(3)
                 airportVolume.Item(availableAirportID) = availableAirportReader.GetString(4)
             Loop
             availableAirportReader.Close()
         Catch ex As Exception
             If availableAirportReader IsNot Nothing Then availableAirportReader.Close()
-            Dim emptyString As String = Nothing
-            Return emptyString
+            Return Nothing
         End Try
 
         'Now translate the AirportID list into something loopable and perhaps more useful for updates
@@ -301,15 +297,15 @@ Partial Public Class Form1
 
         ' The HTML is written in three steps: header first, then one section per airport, then the
         ' closing part from writeENDHTML.
-        createHTML(outputFile, AirportID, "Approach Plates - " & volumeName & " (" & currentVersion() & ")")
+        createHTML(outputFile, airportName, "Approach Plates - " & volumeName & " (" & currentVersion() & ")")
 
-        For Each currentAirport As String In AirportID.Keys
+        For Each currentAirport As String In airportName.Keys
             airportCount += 1
-            airports = mergeDocs(currentAirport)
-            If airports.Count > 0 Then
-                Dim sourceFile As String = My.Settings.AirportSyncDirectory & "\" & airportVolume.Item(currentAirport).ToString() & "\" & airportState.Item(currentAirport).ToString() & "__" & currentAirport & "__" & "[" & AirportID.Item(currentAirport).ToString().Replace("/", "-") & "]" & ".pdf"
+            airportPages = mergeDocs(currentAirport)
+            If airportPages.Count > 0 Then
+                Dim sourceFile As String = My.Settings.AirportSyncDirectory & "\" & airportVolume.Item(currentAirport).ToString() & "\" & airportState.Item(currentAirport).ToString() & "__" & currentAirport & "__" & "[" & airportName.Item(currentAirport).ToString().Replace("/", "-") & "]" & ".pdf"
                 createPNG(sourceFile, workingTempDirectory, currentAirport)
-                createHTML(outputFile, sourceFile, airports, currentAirport, AirportID.Item(currentAirport).ToString(), workingTempDirectory)
+                createHTML(outputFile, sourceFile, airportPages, currentAirport, airportName.Item(currentAirport).ToString(), workingTempDirectory)
 
                 AddCreateProgress(1)
             End If
