@@ -526,24 +526,24 @@ Partial Public Class Form1
     End Sub
 
     Private Function doesAirportExist(ByVal alNum As String) As Boolean
-        Dim cityExistsCmd As String = "SELECT COUNT(*) FROM Airports WHERE [AlNum]=@alNum"
-        Dim cityExists As Integer = 0
+        Dim airportExistsCmd As String = "SELECT COUNT(*) FROM Airports WHERE [AlNum]=@alNum"
+        Dim airportExists As Integer = 0
         chartDBCmd = New OleDb.OleDbCommand
         chartDBCmd.Connection = chartDBConn
 
-        chartDBCmd.CommandText = cityExistsCmd
+        chartDBCmd.CommandText = airportExistsCmd
 
         chartDBCmd.Parameters.Add("alNum", OleDb.OleDbType.VarChar, 255)
         chartDBCmd.Parameters("alNum").Value = alNum
 
         ' On a query failure the count stays 0, and the airport is then treated as new.
         Try
-            cityExists = Convert.ToInt32(chartDBCmd.ExecuteScalar())
+            airportExists = Convert.ToInt32(chartDBCmd.ExecuteScalar())
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
 
-        If cityExists = 0 Then
+        If airportExists = 0 Then
             Return False
         End If
 
@@ -611,8 +611,8 @@ Partial Public Class Form1
         chartDBCmd.Connection = chartDBConn
 
         ' New cities get no value for removed from this INSERT.
-        Dim addAirportCmd As String = "INSERT INTO Cities ([CityName], [State], [Volume]) VALUES (@cityID, @stateID, @cityVolume)"
-        chartDBCmd.CommandText = addAirportCmd
+        Dim addCityCmd As String = "INSERT INTO Cities ([CityName], [State], [Volume]) VALUES (@cityID, @stateID, @cityVolume)"
+        chartDBCmd.CommandText = addCityCmd
 
         chartDBCmd.Parameters.Add("cityID", OleDb.OleDbType.VarChar, 255)
         chartDBCmd.Parameters.Add("stateID", OleDb.OleDbType.VarChar, 255)
