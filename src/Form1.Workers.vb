@@ -434,14 +434,14 @@ Partial Public Class Form1
 
     'Background Worker
     Private Sub OnDownloaderWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
-        Dim remotePath As String = ""
-        Dim localPath As String = ""
+        Dim saveToName As String = ""
+        Dim pdfName As String = ""
         Try
             ' The first key is taken and removed while this worker holds _poolDownload, which the
             ' queue loop gave up for it.
-            remotePath = downloadList.Keys(0).ToString()
-            localPath = downloadList.Item(remotePath).ToString()
-            downloadList.Remove(remotePath)
+            saveToName = downloadList.Keys(0).ToString()
+            pdfName = downloadList.Item(saveToName).ToString()
+            downloadList.Remove(saveToName)
         Catch ex As Exception
 
         End Try
@@ -452,17 +452,17 @@ Partial Public Class Form1
         ' _poolDownloadQueue limits how many transfers are in flight at the same time.
         _poolDownloadQueue.WaitOne()
         Try
-            Dim d As String = My.Settings.SyncDirectory + "\" + System.IO.Path.GetDirectoryName(remotePath)
+            Dim d As String = My.Settings.SyncDirectory + "\" + System.IO.Path.GetDirectoryName(saveToName)
             If Not My.Computer.FileSystem.DirectoryExists(d) Then
                 My.Computer.FileSystem.CreateDirectory(d)
             End If
             AddSyncProgress(0)
 
-            If downloadChart(localPath, remotePath, My.Settings.TPPSyncVersion) = True Then
+            If downloadChart(pdfName, saveToName, My.Settings.TPPSyncVersion) = True Then
                 'If download works, we update the chart, then we AddSyncProgress(1) and release the semaphore
                 _poolSync.WaitOne()
                 Try
-                    updateDownloadedChart(Path.GetFileName(remotePath), My.Settings.TPPSyncVersion)
+                    updateDownloadedChart(Path.GetFileName(saveToName), My.Settings.TPPSyncVersion)
                 Catch ex As Exception
 
                 End Try
@@ -471,7 +471,7 @@ Partial Public Class Form1
             Else
                 'If download fails, we add back to the list of unsucessful downloads
                 _poolDownload.WaitOne()
-                downloadList.Item(remotePath) = localPath
+                downloadList.Item(saveToName) = pdfName
                 _poolDownload.Release()
             End If
         Catch ex As Exception
