@@ -45,7 +45,7 @@ Partial Public Class Form1
 			Dim stateCode As String = stateDoc("state_code").Attributes("ID").InnerText
 			' Each level is reparsed from its own OuterXml, so "//city_name" searches only this
 			' state's subtree. On the original navigator it would match every city in the index.
-			Dim xmlChartStreamState As New StringReader(stateList.Current.OuterXml.ToString)
+			Dim xmlChartStreamState As New StringReader(stateList.Current.OuterXml)
 			Dim xmlChartDocState As New XPathDocument(xmlChartStreamState)
 			Dim cityNav As XPathNavigator = xmlChartDocState.CreateNavigator()
 			Dim cityList As XPathNodeIterator = cityNav.Select("//city_name")
@@ -56,7 +56,7 @@ Partial Public Class Form1
 				Dim volume As String = cityDoc("city_name").Attributes("volume").InnerText
 
 				updateCity(cityName, volume, stateCode)
-				Dim xmlChartStream As New StringReader(cityList.Current.OuterXml.ToString)
+				Dim xmlChartStream As New StringReader(cityList.Current.OuterXml)
 				Dim xmlChartDoc As New XPathDocument(xmlChartStream)
 				Dim airportNav As XPathNavigator = xmlChartDoc.CreateNavigator()
 				Dim airportList As XPathNodeIterator = airportNav.Select("//airport_name")
@@ -71,7 +71,7 @@ Partial Public Class Form1
 					Dim alnumIdent As String = airportDoc("airport_name").Attributes("alnum").InnerText
 
 					updateAirport(alnumIdent, airportID, airportName, icaoIdent, cityName, stateCode)
-					Dim xmlChartStream1 As New StringReader(airportList.Current.OuterXml.ToString)
+					Dim xmlChartStream1 As New StringReader(airportList.Current.OuterXml)
 					Dim xmlChartDoc1 As New XPathDocument(xmlChartStream1)
 					Dim chartNav As XPathNavigator = xmlChartDoc1.CreateNavigator()
 					' "//record" is likewise limited to the current airport because it runs on a
@@ -338,9 +338,7 @@ Partial Public Class Form1
 
 	Private Function currentVersion() As String
 		Dim retString As String
-		Dim retInt As Integer
 		Dim sqlUpdate As String
-		retInt = 0
 		sqlUpdate = "SELECT Min([lastRev]) FROM Charts"
 		chartDBCmd = New OleDbCommand
 		chartDBCmd.Connection = chartDBConn

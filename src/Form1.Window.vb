@@ -474,7 +474,7 @@ Partial Public Class Form1
 
                 ' The new value must not pass Maximum, or the ProgressBar setter throws.
                 Me.prgSync.Value = Me.prgSync.Value + [int]
-                Me.lblProgress.Text = Me.prgSync.Value.ToString().ToString() & "/" & Me.prgSync.Maximum.ToString().ToString()
+                Me.lblProgress.Text = Me.prgSync.Value.ToString() & "/" & Me.prgSync.Maximum.ToString()
             Else
                 Me.prgSync.Style = Windows.Forms.ProgressBarStyle.Continuous
                 lblDatabase.Enabled = True
@@ -536,7 +536,7 @@ Partial Public Class Form1
                     lblSync.Enabled = False
                     btnCreate.Enabled = False
                     Me.prgCreate.Value = Me.prgCreate.Value + [int]
-                    Me.lblCreateProgress.Text = Me.prgCreate.Value.ToString().ToString() & "/" & Me.prgCreate.Maximum.ToString().ToString()
+                    Me.lblCreateProgress.Text = Me.prgCreate.Value.ToString() & "/" & Me.prgCreate.Maximum.ToString()
                 Else
                     lblDatabase.Enabled = True
                     lblSettings.Enabled = True
@@ -728,15 +728,13 @@ Partial Public Class Form1
         swHTML = New StreamWriter(fsHTML)
         swHTML.WriteLine("<p><u><a name=""" & airportID & """></a><b>" & airportID & " - " & airportName & "</b></u></p>")
         For i = 1 To mylist.Count
-            ' Each index walks the key sequence from its start, so writing n keys costs on the
-            ' order of n squared steps.
-            swHTML.WriteLine("<ul><li><a href=""#" & airportID & mylist.Keys.Cast(Of Object)()(i - 1) & """>" & mylist.Keys.Cast(Of Object)()(i - 1) & "</a></ul>")
+            swHTML.WriteLine("<ul><li><a href=""#" & airportID & mylist.GetKey(i - 1) & """>" & mylist.GetKey(i - 1) & "</a></ul>")
         Next
 
         For i = 1 To mylist.Count
             ' This form expects one image per key, named with a "z" prefix and numbered from 1 in
             ' key order.
-            swHTML.WriteLine("<p><a name=""" & airportID & mylist.Keys.Cast(Of Object)()(i - 1) & """></a><img src=""" & tempDir & "\" & "z" & airportID & i & ".png""/></p>")
+            swHTML.WriteLine("<p><a name=""" & airportID & mylist.GetKey(i - 1) & """></a><img src=""" & tempDir & "\" & "z" & airportID & i & ".png""/></p>")
         Next
 
         swHTML.Close()

@@ -390,7 +390,7 @@ Partial Public Class Form1
 
         gfx.DrawString(airportName & " (" & airportID & ")", titleFont, PdfSharp.Drawing.XBrushes.Black, New PdfSharp.Drawing.XRect(0, 20, page.Width, page.Height), PdfSharp.Drawing.XStringFormats.TopCenter)
         gfx.DrawString(City & ", " & State, smallTitleFont, PdfSharp.Drawing.XBrushes.Black, New PdfSharp.Drawing.XRect(0, 20 + titleFont.Height, page.Width, page.Height), PdfSharp.Drawing.XStringFormats.TopCenter)
-        gfx.DrawString("_".PadRight(60, Convert.ToChar("_")), smallTitleFont, PdfSharp.Drawing.XBrushes.Black, New PdfSharp.Drawing.XRect(0, 20 + titleFont.Height + smallTitleFont.Height, page.Width, page.Height), PdfSharp.Drawing.XStringFormats.TopCenter)
+        gfx.DrawString("_".PadRight(60, "_"c), smallTitleFont, PdfSharp.Drawing.XBrushes.Black, New PdfSharp.Drawing.XRect(0, 20 + titleFont.Height + smallTitleFont.Height, page.Width, page.Height), PdfSharp.Drawing.XStringFormats.TopCenter)
 
         i = 6
         ' l is the page number printed for the first chart, and each entry adds that file's page
@@ -411,7 +411,7 @@ Partial Public Class Form1
 
             ' The dot leader pads each line to 60 characters including the page number. For
             ' example, a page number of "12" pads the entry to 58 characters and appends "12".
-            tocEntry = tocEntry.PadRight(60 - right.Length(), Convert.ToChar("."))
+            tocEntry = tocEntry.PadRight(60 - right.Length(), "."c)
             tocEntry = tocEntry & right
             l += singleDoc.PageCount
             singleDoc.Close()
